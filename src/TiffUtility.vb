@@ -105,7 +105,10 @@ Public Class TiffUtility
                     fileName = docNumber & "-" & pageCnt.ToString.PadLeft(4, "0"c) & ".tif"
                     ' SelectActiveFrame takes a zero-based index, hence i - 1.
                     multiTiffBmp.SelectActiveFrame(FrameDimension.Page, i - 1)
-                    multiTiffBmp.Save(destinationPath & fileName, imageEnc, encParams)
+                    ' Saving the bitmap itself writes all of its frames, so a copy of the active frame is saved.
+                    Using pageBmp As Bitmap = multiTiffBmp.Clone(New Rectangle(0, 0, multiTiffBmp.Width, multiTiffBmp.Height), multiTiffBmp.PixelFormat)
+                        pageBmp.Save(destinationPath & fileName, imageEnc, encParams)
+                    End Using
                     ' The counter is advanced only after Save returns for that page.
                     frmMain.iActualPageCount += 1
                 Next
