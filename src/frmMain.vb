@@ -1,4 +1,3 @@
-
 Public Class frmMain
 
     ''' <summary>The pages written so far for the current document.</summary>
