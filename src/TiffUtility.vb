@@ -100,20 +100,24 @@ Public Class TiffUtility
                 'of working with them by using SelectActiveFrame you can jump toa ny page you wish.
                 bitDepth = multiTiffBmp.GetFrameCount(FrameDimension.Page)
                 ' bitDepth holds the number of pages returned by GetFrameCount.
-                For i = 1 To bitDepth
-                    pageCnt = i + PageCount
-                    fileName = docNumber & "-" & pageCnt.ToString.PadLeft(4, "0"c) & ".tif"
-                    ' SelectActiveFrame takes a zero-based index, hence i - 1.
-                    multiTiffBmp.SelectActiveFrame(FrameDimension.Page, i - 1)
-                    ' Saving the bitmap itself writes all of its frames, so a copy of the active frame is saved.
-                    Using pageBmp As Bitmap = multiTiffBmp.Clone(New Rectangle(0, 0, multiTiffBmp.Width, multiTiffBmp.Height), multiTiffBmp.PixelFormat)
-                        pageBmp.Save(destinationPath & fileName, imageEnc, encParams)
-                    End Using
-                    ' The counter is advanced only after Save returns for that page.
-                    frmMain.iActualPageCount += 1
-                Next
-                ' Image.FromFile keeps the source file locked until the bitmap is disposed.
-                multiTiffBmp.Dispose()
+                Try
+                    For i = 1 To bitDepth
+                        pageCnt = i + PageCount
+                        fileName = docNumber & "-" & pageCnt.ToString.PadLeft(4, "0"c) & ".tif"
+                        ' SelectActiveFrame takes a zero-based index, hence i - 1.
+                        multiTiffBmp.SelectActiveFrame(FrameDimension.Page, i - 1)
+                        ' Saving the bitmap itself writes all of its frames, so a copy of the active frame is saved.
+                        Using pageBmp As Bitmap = multiTiffBmp.Clone(New Rectangle(0, 0, multiTiffBmp.Width, multiTiffBmp.Height), multiTiffBmp.PixelFormat)
+                            pageBmp.Save(destinationPath & fileName, imageEnc, encParams)
+                        End Using
+                        ' The counter is advanced only after Save returns for that page.
+                        frmMain.iActualPageCount += 1
+                    Next
+                Finally
+                    ' Image.FromFile keeps the source file locked until the bitmap is disposed, so it is
+                    ' disposed even when a page cannot be saved.
+                    multiTiffBmp.Dispose()
+                End Try
             End If
         End If
     End Sub
@@ -138,8 +142,10 @@ Public Class TiffUtility
         'I am going to load the JPG file and do some processing and save it as tiff
         m_textDetector = New Atalasoft.Imaging.ImageProcessing.Document.AdaptiveThresholdCommand
         ' Thresholding produces the black-and-white page that the Modified1D fax compression
-        ' below is applied to.
-        image = m_textDetector.Apply(image).Image
+        ' below is applied to. The loaded image is disposed once the thresholded one replaces it.
+        Using source As AtalaImage = image
+            image = m_textDetector.Apply(source).Image
+        End Using
 
         'Create new TiffDirectory based on the image and the TIFF compression
         tiffDir = New Atalasoft.Imaging.Codec.Tiff.TiffDirectory( _
@@ -154,12 +160,11 @@ Public Class TiffUtility
             ' The page is counted only once the TIFF file has been saved.
             frmMain.iActualPageCount += 1
         Finally
-            ' The directory is disposed even when Save throws, and the exception still reaches
-            ' the caller.
+            ' The directory and the thresholded image are disposed even when Save throws, and the
+            ' exception still reaches the caller.
             If Not tiffDir Is Nothing Then DirectCast(tiffDir, IDisposable).Dispose()
+            image.Dispose()
         End Try
-
-        image.Dispose()
 
     End Sub
 
