@@ -23,7 +23,7 @@ Public Class TiffUtility
         Dim multiTiffBmp As Bitmap
         Dim imageEnc As ImageCodecInfo
         Dim encParams As New EncoderParameters(1)
-        Dim bitDepth As Integer
+        Dim frameCount As Integer
         Dim i As Integer
         Dim pageCnt As Integer
 
@@ -98,10 +98,9 @@ Public Class TiffUtility
             If Not multiTiffBmp Is Nothing Then
                 'One time you know number of frames, you are in complete control 
                 'of working with them by using SelectActiveFrame you can jump toa ny page you wish.
-                bitDepth = multiTiffBmp.GetFrameCount(FrameDimension.Page)
-                ' bitDepth holds the number of pages returned by GetFrameCount.
+                frameCount = multiTiffBmp.GetFrameCount(FrameDimension.Page)
                 Try
-                    For i = 1 To bitDepth
+                    For i = 1 To frameCount
                         pageCnt = i + PageCount
                         fileName = docNumber & "-" & pageCnt.ToString.PadLeft(4, "0"c) & ".tif"
                         ' SelectActiveFrame takes a zero-based index, hence i - 1.
