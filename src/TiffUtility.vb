@@ -128,7 +128,7 @@ Public Class TiffUtility
     Public Sub ConvertJpegToTiff(ByVal fileName As String, ByVal docNumber As String, _
           ByVal destinationPath As String, ByVal pageCount As Integer)
 
-        Dim m_textDetector As Atalasoft.Imaging.ImageProcessing.Document.AdaptiveThresholdCommand
+        Dim thresholdCommand As Atalasoft.Imaging.ImageProcessing.Document.AdaptiveThresholdCommand
         Dim tiffFileName As String
         Dim image As AtalaImage
         Dim tiffDir As Atalasoft.Imaging.Codec.Tiff.TiffDirectory
@@ -139,11 +139,11 @@ Public Class TiffUtility
         image = New AtalaImage(fileName)
 
         'I am going to load the JPG file and do some processing and save it as tiff
-        m_textDetector = New Atalasoft.Imaging.ImageProcessing.Document.AdaptiveThresholdCommand
+        thresholdCommand = New Atalasoft.Imaging.ImageProcessing.Document.AdaptiveThresholdCommand
         ' Thresholding produces the black-and-white page that the Modified1D fax compression
         ' below is applied to. The loaded image is disposed once the thresholded one replaces it.
         Using source As AtalaImage = image
-            image = m_textDetector.Apply(source).Image
+            image = thresholdCommand.Apply(source).Image
         End Using
 
         'Create new TiffDirectory based on the image and the TIFF compression
