@@ -56,7 +56,7 @@ Public Class TiffUtility
         'which keeps the GUID of different encoding parameters, as you might image compression
         'is one of this type of parameters; therefore, we have choosen to create an EncoderParameter 
         'and pass it to EncoderParameters class constructor
-        encParams.Param(0) = New EncoderParameter(Encoder.Compression, CLng(EncoderValue.CompressionCCITT4))
+        encParams.Param(0) = New EncoderParameter(Encoder.Compression, EncoderValue.CompressionCCITT4)
 
         'Sixth constractor in this recipe indicates that there is three variables to construct 
         'EncoderParameter Class. 
